@@ -1,0 +1,82 @@
+Option Strict On
+Option Explicit On 
+#Region "Scaling"
+''' <summary>
+''' Scales forms and controls to the primary screen relative to 1280 x 1024.
+''' </summary>
+Friend Class ScreenScale
+
+    Private Const X_RESOLUTION As Int16 = 1280             'This is your devepolment screen resolution
+    Private Const Y_RESOLUTION As Int16 = 1024             'This is your devepolment screen resolution
+    Public X As Double
+    Public Y As Double
+
+
+    Sub SetDeviceIndependentWindow(ByVal ParamArray FormNamen() As Form)
+        Dim deltah As Int32
+        Dim NAME As String
+        Dim altesHoehe As Int32
+        Dim altesBreite As Int32
+        Dim deltabreite As Int32
+        Dim anzahlformen As Int32
+        anzahlformen = FormNamen.Length
+        ' At 1920 x 1080, X = 1.5 and Y ≈ 1.055, so aspect ratios change.
+        X = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width / 1280
+        Y = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height / 1024
+        'Do we really need to bother?
+        If X = 1 And Y = 1 Then
+            Exit Sub
+        End If
+        Dim anzahlctl As Int32
+        For Each Frm As Form In FormNamen
+            NAME = Frm.Name
+            'store original height and width to help with moving controls
+            altesHoehe = Frm.Height
+            altesBreite = Frm.Width
+            'Now resize the form - controls are not resized yet
+            Frm.Height = CInt(Frm.Height * Y)
+            Frm.Width = CInt(Frm.Width * X)
+            'Work out the deltas
+            deltah = Frm.Height - altesHoehe
+            deltabreite = Frm.Width - altesBreite
+            'Center the form
+            Frm.Left = Frm.Left - CInt(deltabreite / 2)
+            Frm.Top = Frm.Top - CInt(deltah / 2)
+            ' CtlLoop resizes each control and its direct children only; controls nested deeper
+            ' keep their size.
+            For Each ctl As Control In Frm.Controls
+                anzahlctl = Frm.Controls.Count
+                Call CtlLoop(ctl)
+            Next
+        Next
+    End Sub
+    Sub CtlLoop(ByVal Ctl As Control)
+        Dim NAME As String
+        NAME = Ctl.Name
+        Call ControlResize(Ctl)
+        If Ctl.HasChildren Then
+            Dim Count As Int32
+            For Each Ctl1 As Control In Ctl.Controls
+                Count = Ctl.Controls.Count
+                NAME = Ctl1.Name
+                Call ControlResize(Ctl1)
+            Next
+        End If
+    End Sub
+    Sub ControlResize(ByVal Ctl As Control)
+        Dim boundHeight As Int32
+        With Ctl
+            Try
+                ' Font size follows X only; a failure keeps the old font and the bounds are still
+                ' scaled.
+                .Font = New System.Drawing.Font(.Font.FontFamily, .Font.Size * CSng(X), .Font.Style, System.Drawing.GraphicsUnit.Point)
+            Catch
+            End Try
+            'The .SetBounds(blah", blah, blah, blah) call below resizes all controls as if they are losely glued to the
+            'top left corner. We must adjust the top and left properties so that everything stays w.r.t. the parents 
+            .SetBounds(CInt(.Left * X), CInt(.Top * Y), CInt(.Width * X), CInt(.Height * Y))
+            boundHeight = .Height
+        End With
+    End Sub
+End Class
+#End Region
