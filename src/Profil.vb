@@ -197,7 +197,7 @@ Public Partial Class Profil
                     If werte(zähler, 3) >= 0 Then
                         schwierigkeit = schwierigkeit + (werte(zähler, 3) * werte(zähler, 3) * CSng(km1 - (vergleich - intervall)) / 1000)
                     Else
-                        schwierigkeit = schwierigkeit - schwierigkeit1
+                        schwierigkeit = schwierigkeit
                     End If
                 Else
                     ' The merged final segment replaces the last interval's difficulty with one
@@ -205,7 +205,7 @@ Public Partial Class Profil
                     If werte(zähler, 3) >= 0 Then
                         schwierigkeit = schwierigkeit - schwierigkeit1 + (werte(zähler, 3) * werte(zähler, 3) * CSng((km1 - (vergleich - intervall)) + intervall) / 1000)
                     Else
-                        schwierigkeit = schwierigkeit
+                        schwierigkeit = schwierigkeit - schwierigkeit1
                     End If
                 End If
                 'durchschn. Steigung berechnen
@@ -356,13 +356,13 @@ Public Partial Class Profil
                 Next
 
                 'Höhe 1 dem Feld "Höhe" zuordnen
-                höhe1 = uwerte(i - 1, 1)
+                höhe1 = uwerte(i, 1)
                 'Höhe1 einsetzen
                 If höhe1 > maxy Then
                     maxy = höhe1
                 End If
                 'Kilometer
-                km1 = uwerte(i - 1, 2)
+                km1 = uwerte(i, 2)
                 ' Same 65 % rule as the table branch: a long remainder becomes its own segment, a
                 ' short one extends the last.
                 If (km1 - (vergleich - intervall)) > intervall * 0.65 Then
@@ -384,13 +384,13 @@ Public Partial Class Profil
                     If werte(zähler, 3) >= 0 Then
                         schwierigkeit = schwierigkeit + (werte(zähler, 3) * werte(zähler, 3) * CSng(km1 - (vergleich - intervall)) / 1000)
                     Else
-                        schwierigkeit = schwierigkeit - schwierigkeit1
+                        schwierigkeit = schwierigkeit
                     End If
                 Else
                     If werte(zähler, 3) >= 0 Then
                         schwierigkeit = schwierigkeit - schwierigkeit1 + (werte(zähler, 3) * werte(zähler, 3) * CSng((km1 - (vergleich - intervall)) + intervall) / 1000)
                     Else
-                        schwierigkeit = schwierigkeit
+                        schwierigkeit = schwierigkeit - schwierigkeit1
                     End If
                 End If
                 'durchschn. Steigung berechnen
@@ -442,6 +442,8 @@ Public Partial Class Profil
         bildhoehe = Me.Height * 0.95
         bild = New Bitmap(CInt(bildbreite), CInt(bildhoehe)) 'Bildbreite und -höhe festlegen
 
+        ' Under Mono the first Paint comes before Activated, so the values are read here then.
+        If zeichnen2 Then ProfilActivated(sender, e)
         If zähler = 1 Then
             Exit Sub
         End If
