@@ -1,7 +1,6 @@
 ' Stand-in for Microsoft Excel, a host program that cannot run here. CreateObject("Excel.Application")
 ' finds this class by its ProgId. It holds only the members the program calls and reads the first
 ' sheet of a real .xls or .xlsx file through the ExcelDataReader package.
-Imports System.Collections.Generic
 Imports System.IO
 Imports ExcelDataReader
 
