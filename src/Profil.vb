@@ -445,6 +445,7 @@ Public Partial Class Profil
         ' Under Mono the first Paint comes before Activated, so the values are read here then.
         If zeichnen2 Then ProfilActivated(sender, e)
         If zähler = 1 Then
+            bild.Dispose()
             Exit Sub
         End If
 
@@ -456,6 +457,7 @@ Public Partial Class Profil
         ' screen.
         z = Graphics.FromImage(bild)
         If Not speichern Then
+            z.Dispose()
             z = e.Graphics
         End If
 
@@ -710,7 +712,7 @@ Public Partial Class Profil
             End If
         Next
         If y2 > 3 Then
-            vergleich2 = z.MeasureString(CStr(Math.Round(werte(zähler, 2) / 1000, nachkommastellen)), schrift_b_h)
+            vergleich2 = z.MeasureString((werte(zähler, 2) / 1000).ToString("N1"), schrift_b_h)
             vergleich_h2 = vergleich2.Width
             z.DrawString((werte(zähler, 2) / 1000).ToString("N1"), schrift_b_h, schrift_b_s, (werte(zähler, 2) * zoomfaktorbreite) - vergleich_h2 / 2 + minx, y3 - werte(1, 1) * höhenfaktor + 6)
         End If
@@ -755,10 +757,13 @@ Public Partial Class Profil
         If speichern Then
             bild.Save(datei2)
             speichern = False
+            ' Refresh paints again at once and replaces z, so the bitmap's graphics go first.
+            z.Dispose()
             Me.Refresh()
         End If
 
         z.Dispose()
+        bild.Dispose()
     End Sub
 
 #End Region

@@ -59,7 +59,10 @@ Friend Class ScreenScale
             For Each Ctl1 As Control In Ctl.Controls
                 Count = Ctl.Controls.Count
                 NAME = Ctl1.Name
+                Dim geerbt As Boolean = Ctl1.Font Is Ctl.Font
                 Call ControlResize(Ctl1)
+                ' A child that took its font from Ctl takes Ctl's scaled font again, not scaled twice.
+                If geerbt Then Ctl1.ResetFont()
             Next
         End If
     End Sub

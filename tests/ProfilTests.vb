@@ -92,6 +92,16 @@ Public Class ProfilTests
     End Sub
 
     <Fact>
+    Public Sub ScalingGivesInheritedFontOnce()
+        Dim sc As New ScreenScale With {.X = 1.5, .Y = 1}
+        Dim gruppe As New Panel With {.Font = New Drawing.Font("Arial", 10)}
+        Dim beschriftung As New Label
+        gruppe.Controls.Add(beschriftung)
+        sc.CtlLoop(gruppe)
+        Assert.Equal(15, beschriftung.Font.Size)
+    End Sub
+
+    <Fact>
     Public Sub NoFileOpensNoProfile()
         Dim f As New MainForm
         f.Show()
