@@ -14,22 +14,17 @@ Friend Class ScreenScale
 
     Sub SetDeviceIndependentWindow(ByVal ParamArray FormNamen() As Form)
         Dim deltah As Int32
-        Dim NAME As String
         Dim altesHoehe As Int32
         Dim altesBreite As Int32
         Dim deltabreite As Int32
-        Dim anzahlformen As Int32
-        anzahlformen = FormNamen.Length
         ' At 1920 x 1080, X = 1.5 and Y ≈ 1.055, so aspect ratios change.
-        X = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width / 1280
-        Y = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height / 1024
+        X = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width / X_RESOLUTION
+        Y = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height / Y_RESOLUTION
         'Do we really need to bother?
         If X = 1 And Y = 1 Then
             Exit Sub
         End If
-        Dim anzahlctl As Int32
         For Each Frm As Form In FormNamen
-            NAME = Frm.Name
             'store original height and width to help with moving controls
             altesHoehe = Frm.Height
             altesBreite = Frm.Width
@@ -45,20 +40,14 @@ Friend Class ScreenScale
             ' CtlLoop resizes each control and its direct children only; controls nested deeper
             ' keep their size.
             For Each ctl As Control In Frm.Controls
-                anzahlctl = Frm.Controls.Count
                 Call CtlLoop(ctl)
             Next
         Next
     End Sub
     Sub CtlLoop(ByVal Ctl As Control)
-        Dim NAME As String
-        NAME = Ctl.Name
         Call ControlResize(Ctl)
         If Ctl.HasChildren Then
-            Dim Count As Int32
             For Each Ctl1 As Control In Ctl.Controls
-                Count = Ctl.Controls.Count
-                NAME = Ctl1.Name
                 Dim geerbt As Boolean = Ctl1.Font Is Ctl.Font
                 Call ControlResize(Ctl1)
                 ' A child that took its font from Ctl takes Ctl's scaled font again, not scaled twice.
@@ -67,7 +56,6 @@ Friend Class ScreenScale
         End If
     End Sub
     Sub ControlResize(ByVal Ctl As Control)
-        Dim boundHeight As Int32
         With Ctl
             Try
                 ' Font size follows X only; a failure keeps the old font and the bounds are still
@@ -78,7 +66,6 @@ Friend Class ScreenScale
             'The .SetBounds(blah", blah, blah, blah) call below resizes all controls as if they are losely glued to the
             'top left corner. We must adjust the top and left properties so that everything stays w.r.t. the parents 
             .SetBounds(CInt(.Left * X), CInt(.Top * Y), CInt(.Width * X), CInt(.Height * Y))
-            boundHeight = .Height
         End With
     End Sub
 End Class
