@@ -69,23 +69,18 @@ Public Partial Class Profil
             Dim lat1() As Double 'Breitengrade nach dem Einlesen der GPX-Datei
             Dim long1() As Double 'Längengrade nach dem Einlesen der GPX-Datei
             Dim ele1() As Double
-            Dim lat2 As Double 'Breitengrade nach dem Einlesen der GPX-Datei
-            Dim long2 As Double 'Längengrade nach dem Einlesen der GPX-Datei
             Dim deltax As Double
             Dim deltay As Double
             Dim dist1 As Double
             Dim dist2 As Double
             Dim winkel As Double
             Dim i As Integer
-            Dim V As Integer
             Dim dateiLeser As StreamReader
 
-            Dim prunde As Integer
             Dim uwerte(1, 1) As Integer
             Dim errech As Double
             Dim ln As String
             zeichnen2 = False
-            Dim km As Double
             Dim k As Double
 
             If datei.EndsWith(".xls") Or datei.EndsWith(".XLS") Or datei.EndsWith(".xlsx") Or datei.EndsWith(".XLSX") Then
@@ -196,8 +191,6 @@ Public Partial Class Profil
                 If (km1 - (vergleich - intervall)) > intervall * 0.65 Then
                     If werte(zähler, 3) >= 0 Then
                         schwierigkeit = schwierigkeit + (werte(zähler, 3) * werte(zähler, 3) * CSng(km1 - (vergleich - intervall)) / 1000)
-                    Else
-                        schwierigkeit = schwierigkeit
                     End If
                 Else
                     ' The merged final segment replaces the last interval's difficulty with one
@@ -265,8 +258,6 @@ Public Partial Class Profil
                             If k = 0 Or k > ele1(zähler - 1) Then
                                 k = ele1(zähler - 1)
                             End If
-                        Else
-                            zähler = zähler
                         End If
                     End If
                 End While
@@ -290,7 +281,6 @@ Public Partial Class Profil
                     ' skipped. There the argument can round slightly above 1, and ACos returns NaN
                     ' for that.
                     If deltax = dist1 And deltay = dist2 Then
-                        errech = (errech)
                         uwerte(i + 1, 1) = ele1(i + 1)
                         uwerte(i + 1, 2) = Math.Round(errech)
                     Else
@@ -308,15 +298,11 @@ Public Partial Class Profil
                 Next
 
                 werte(1, 1) = uwerte(1, 1)
-                werte(1, 2) = werte(1, 2)
                 ' From here on zähler counts resampled rows of werte, no longer GPX points.
                 zähler = 1
                 Dim b As Integer
-                Dim hoehedif As Single
-                Dim abstandshuehner As Integer
                 ' The previous loop leaves i equal to the number of points read.
                 For b = 2 To i
-                    Dim km1aaa As Double
                     ' Same stepping back as in the table branch: a gap of several intervals
                     ' between two points is sampled once per interval.
                     If uwerte(b, 2) > vergleich Then
@@ -325,7 +311,6 @@ Public Partial Class Profil
                         End If
                         zähler = zähler + 1
                         höhe1 = uwerte(b - 1, 1)
-                        prunde = höhe1
                         höhe2 = uwerte(b, 1)
                         höhedif = höhe2 - höhe1
                         km1 = uwerte(b - 1, 2)
@@ -383,8 +368,6 @@ Public Partial Class Profil
                 If (km1 - (vergleich - intervall)) > intervall * 0.65 Then
                     If werte(zähler, 3) >= 0 Then
                         schwierigkeit = schwierigkeit + (werte(zähler, 3) * werte(zähler, 3) * CSng(km1 - (vergleich - intervall)) / 1000)
-                    Else
-                        schwierigkeit = schwierigkeit
                     End If
                 Else
                     If werte(zähler, 3) >= 0 Then
@@ -410,7 +393,6 @@ Public Partial Class Profil
 
     Private Sub Profil_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
 
-        Dim Profil As New Profil
         Dim punkt1 As New Point
         Dim punkt2 As New Point
         Dim i As Integer
@@ -418,7 +400,6 @@ Public Partial Class Profil
         Dim stift As New Pen(Color.Black, 2) 'Stift "Black" zuweisen
         Dim farbe As New SolidBrush(Color.Black) 'Farbe "Schwarz" zuweisen
         'Schriftart-Beschreibungen
-        Dim schrift_a_h As New Font("Arial", 10, FontStyle.Bold)
         Dim schrift_b_s As New SolidBrush(Color.Black)
         Dim steigung1 As Double
         Dim l As Integer
@@ -426,7 +407,6 @@ Public Partial Class Profil
         Dim weitegrad As Double
         Dim bildbreite As Integer
         Dim rundung As Integer = 20
-        Dim nachkommastellen As Integer
         'Bild
         Dim zoomfaktorbreite As Single
         Dim höhenfaktor As Single
