@@ -70,11 +70,10 @@ Module Module1
     Public endetabelle As Int32
     ''' <summary>
     ''' theBMP must be a Bitmap, or the cast below throws InvalidCastException. The icon takes
-    ''' theBMP's own size, since the bitmap of newSize is replaced before use.
+    ''' theBMP's own size; newSize is not used.
     ''' </summary>
     Public Function convBMPtoICO(ByVal theBMP As System.Drawing.Image, ByVal newSize As System.Drawing.Size) As System.Drawing.Icon
-        Dim retIcon As New System.Drawing.Bitmap(newSize.Width, newSize.Height)
-        retIcon = CType(theBMP, System.Drawing.Bitmap)
+        Dim retIcon As System.Drawing.Bitmap = CType(theBMP, System.Drawing.Bitmap)
         Return (System.Drawing.Icon.FromHandle(retIcon.GetHicon))
     End Function
 End Module
