@@ -69,10 +69,10 @@ Public Partial Class Profil
             Dim lat1() As Double 'Breitengrade nach dem Einlesen der GPX-Datei
             Dim long1() As Double 'Längengrade nach dem Einlesen der GPX-Datei
             Dim ele1() As Double
-            Dim deltax As Double
-            Dim deltay As Double
-            Dim dist1 As Double
-            Dim dist2 As Double
+            Dim lat1rad As Double
+            Dim long1rad As Double
+            Dim lat2rad As Double
+            Dim long2rad As Double
             Dim winkel As Double
             Dim i As Integer
             Dim dateiLeser As StreamReader
@@ -273,21 +273,21 @@ Public Partial Class Profil
                 uwerte(1, 2) = 0
                 For i = 1 To zähler - 2
 
-                    deltax = (lat1(i) / 180) * Math.PI
-                    deltay = (long1(i) / 180) * Math.PI
-                    dist1 = (lat1(i + 1) / 180) * Math.PI
-                    dist2 = (long1(i + 1) / 180) * Math.PI
+                    lat1rad = (lat1(i) / 180) * Math.PI
+                    long1rad = (long1(i) / 180) * Math.PI
+                    lat2rad = (lat1(i + 1) / 180) * Math.PI
+                    long2rad = (long1(i + 1) / 180) * Math.PI
                     ' For identical consecutive points the distance stays unchanged and ACos is
                     ' skipped. There the argument can round slightly above 1, and ACos returns NaN
                     ' for that.
-                    If deltax = dist1 And deltay = dist2 Then
+                    If lat1rad = lat2rad And long1rad = long2rad Then
                         uwerte(i + 1, 1) = ele1(i + 1)
                         uwerte(i + 1, 2) = Math.Round(errech)
                     Else
                         ' Spherical law of cosines gives the central angle in radians. Multiplied
                         ' by the 6378137 m earth radius, 0.001° of latitude (1.745E-5 rad) comes
                         ' to about 111 m.
-                        winkel = ACos(Sin(deltax) * Sin(dist1) + Cos(deltax) * Cos(dist1) * Cos(dist2 - deltay))
+                        winkel = ACos(Sin(lat1rad) * Sin(lat2rad) + Cos(lat1rad) * Cos(lat2rad) * Cos(long2rad - long1rad))
                         errech = errech + winkel * 6378137.0 'hochrechnen
                         uwerte(i + 1, 1) = ele1(i + 1)
                         If ele1(i + 1) > maxy Then
@@ -403,7 +403,7 @@ Public Partial Class Profil
         Dim schrift_b_s As New SolidBrush(Color.Black)
         Dim steigung1 As Double
         Dim l As Integer
-        Dim y2 As Integer = 0
+        Dim schriftgroesse As Integer = 0
         Dim weitegrad As Double
         Dim bildbreite As Integer
         Dim rundung As Integer = 20
@@ -442,15 +442,15 @@ Public Partial Class Profil
         End If
 
         zoomfaktorbreite = werte(zähler, 2)
-        Dim minx2 As Integer
+        Dim miny As Integer
 
-        minx2 = CInt(werte(1, 1))
+        miny = CInt(werte(1, 1))
 
         ' The scan for the lowest height ends at the first row whose height is 0, so rows past
         ' zähler must be 0. A real height of exactly 0 also ends it.
         While werte(l, 1) <> 0
-            If werte(l, 1) < minx2 Then
-                minx2 = CInt(werte(l, 1))
+            If werte(l, 1) < miny Then
+                miny = CInt(werte(l, 1))
             End If
             l = l + 1
         End While
@@ -461,15 +461,15 @@ Public Partial Class Profil
         höhenfaktor = zoomfaktorlaenge * 0.7 / (maxy - werte(1, 1))
         ' The height range between lowest and highest point fills 70 % of 95 % of the screen
         ' height; this replaces the value computed one line above.
-        höhenfaktor = zoomfaktorlaenge * 0.7 / (maxy - minx2)
+        höhenfaktor = zoomfaktorlaenge * 0.7 / (maxy - miny)
         ' When the start lies above the lowest point, the profile is shifted by that height
         ' difference in pixels instead of the default 20.
-        If werte(1, 1) <> minx2 Then 'Hier wird das Profil verschoben, wenn es im negativen bereich liegt.
-            rundung = CInt((werte(1, 1) - minx2) * höhenfaktor)
+        If werte(1, 1) <> miny Then 'Hier wird das Profil verschoben, wenn es im negativen bereich liegt.
+            rundung = CInt((werte(1, 1) - miny) * höhenfaktor)
         End If
         ' Baseline pixel row. It equals (maxy - lowest) * höhenfaktor + rundung + 50 measured from
         ' the top.
-        y3 = (maxy + werte(1, 1) - minx2) * höhenfaktor + rundung + 50
+        y3 = (maxy + werte(1, 1) - miny) * höhenfaktor + rundung + 50
         minx = 50
 
 
@@ -501,21 +501,21 @@ Public Partial Class Profil
         ' The first comparison uses the height of "10,5", later ones its width. The size is capped
         ' at 12 and raised to at least 1.
         While vergleich_h <= kilometerschritte - 2
-            y2 = y2 + 1
-            schrift_a_s2 = New Font("Verdana", y2, FontStyle.Bold)
+            schriftgroesse = schriftgroesse + 1
+            schrift_a_s2 = New Font("Verdana", schriftgroesse, FontStyle.Bold)
             vergleich = z.MeasureString("10,5", schrift_a_s2)
             vergleich_h = vergleich.Width
         End While
-        If y2 > 12 Then
-            y2 = 12
+        If schriftgroesse > 12 Then
+            schriftgroesse = 12
         End If
-        If y2 = 0 Then
-            y2 = 1
+        If schriftgroesse = 0 Then
+            schriftgroesse = 1
         End If
-        schrift_a_s2 = New Font("Arial", y2 + 1, FontStyle.Bold)
+        schrift_a_s2 = New Font("Arial", schriftgroesse + 1, FontStyle.Bold)
 
         'Schriftgröße h-Bezeiungen
-        y2 = 0
+        schriftgroesse = 0
         Dim schrift_b_h As New Font("Verdana", 2, FontStyle.Bold)
         Dim vergleich2 As System.Drawing.SizeF
         ' These intervals give fractional kilometre marks, so labels get one decimal and "10,5" is
@@ -527,8 +527,8 @@ Public Partial Class Profil
         End If
         Dim vergleich_h2 As Single = vergleich2.Width
         While vergleich_h2 <= kilometerschritte - 2
-            y2 = y2 + 1
-            schrift_b_h = New Font("Verdana", y2, FontStyle.Bold)
+            schriftgroesse = schriftgroesse + 1
+            schrift_b_h = New Font("Verdana", schriftgroesse, FontStyle.Bold)
             If intervall = 500 Or intervall = 1500 Or intervall = 100 Or intervall = 200 Then
                 vergleich2 = z.MeasureString("10,5", schrift_b_h)
             Else
@@ -537,32 +537,32 @@ Public Partial Class Profil
             vergleich_h2 = vergleich2.Width
         End While
 
-        If y2 > 12 Then
-            y2 = 12
+        If schriftgroesse > 12 Then
+            schriftgroesse = 12
         End If
-        If y2 = 0 Then
-            y2 = 1
+        If schriftgroesse = 0 Then
+            schriftgroesse = 1
         End If
-        schrift_b_h = New Font("Verdana", y2, FontStyle.Bold)
+        schrift_b_h = New Font("Verdana", schriftgroesse, FontStyle.Bold)
 
         'Schriftgröße Steigungswerte
-        y2 = 0
+        schriftgroesse = 0
         Dim schrift_c_s2 As New Font("Verdana", 2, FontStyle.Bold)
         Dim vergleich3 As System.Drawing.SizeF = z.MeasureString("10,5", schrift_c_s2)
         Dim vergleich_h3 As Single = vergleich3.Width
         While vergleich_h3 <= kilometerschritte - 2
-            y2 = y2 + 1
-            schrift_c_s2 = New Font("Verdana", y2, FontStyle.Bold)
+            schriftgroesse = schriftgroesse + 1
+            schrift_c_s2 = New Font("Verdana", schriftgroesse, FontStyle.Bold)
             vergleich3 = z.MeasureString("10,5", schrift_c_s2)
             vergleich_h3 = vergleich3.Width
         End While
-        If y2 > 12 Then
-            y2 = 12
+        If schriftgroesse > 12 Then
+            schriftgroesse = 12
         End If
-        If y2 = 0 Then
-            y2 = 1
+        If schriftgroesse = 0 Then
+            schriftgroesse = 1
         End If
-        schrift_c_s2 = New Font("Verdana", y2, FontStyle.Bold)
+        schrift_c_s2 = New Font("Verdana", schriftgroesse, FontStyle.Bold)
 
         Dim schattierung(zähler) As Boolean
         For i = 2 To zähler
@@ -674,9 +674,9 @@ Public Partial Class Profil
             ' Corners run base left, base right, top right, top left, so the fill covers
             ' everything from the baseline up to the slope.
             z.FillPolygon(farbe, punkteSchraege)
-            ' y2 now holds the gradient label size. All labels and divider lines are drawn only
-            ' when it is above 3, i.e. when the segments are wide enough.
-            If y2 > 3 Then
+            ' schriftgroesse now holds the gradient label size. All labels and divider lines are
+            ' drawn only when it is above 3, i.e. when the segments are wide enough.
+            If schriftgroesse > 3 Then
                 If intervall = 500 Or intervall = 1500 Or intervall = 100 Or intervall = 200 Then
                     vergleich2 = z.MeasureString((werte(i - 1, 2) / 1000).ToString("N1"), schrift_b_h)
                 Else
@@ -691,19 +691,19 @@ Public Partial Class Profil
                 End If
             End If
         Next
-        If y2 > 3 Then
+        If schriftgroesse > 3 Then
             vergleich2 = z.MeasureString((werte(zähler, 2) / 1000).ToString("N1"), schrift_b_h)
             vergleich_h2 = vergleich2.Width
             z.DrawString((werte(zähler, 2) / 1000).ToString("N1"), schrift_b_h, schrift_b_s, (werte(zähler, 2) * zoomfaktorbreite) - vergleich_h2 / 2 + minx, y3 - werte(1, 1) * höhenfaktor + 6)
         End If
 
-        If y2 > 3 Then
+        If schriftgroesse > 3 Then
             For i = 2 To zähler
                 z.DrawLine(stift, werte(i, 2) * zoomfaktorbreite + minx, y3 - werte(1, 1) * höhenfaktor, werte(i, 2) * zoomfaktorbreite + minx, y3 - werte(i, 1) * höhenfaktor - rundung)
             Next
         End If
 
-        If y2 > 3 Then
+        If schriftgroesse > 3 Then
             For i = 2 To zähler
                 ' The label is centred within this segment's pixel width.
                 kilometerschritte = CInt((werte(i, 2) * zoomfaktorbreite) - (werte(i - 1, 2) * zoomfaktorbreite))
@@ -720,7 +720,7 @@ Public Partial Class Profil
         End If
 
 
-        If y2 > 3 Then
+        If schriftgroesse > 3 Then
 
             ' With -90° a world point (u, v) lands on screen at (v, -u). Passing -y and x
             ' therefore places the upward-reading text at pixel (x, y).
